@@ -291,9 +291,9 @@ Public Class frmRasConnectionInfo
             iCount = iCount + 1
             code(iCount) = "End Function"
 
-            ' Shrinks the 101-entry buffer to the lines written plus one empty slot, so the unused
-            ' entries are not shown as blank lines.
-            ReDim Preserve code(iCount + 1)
+            ' Shrinks the 101-entry buffer to the lines written, so the unused entries are not
+            ' shown as blank lines.
+            ReDim Preserve code(iCount)
             txtVBCode.Lines = code
         End With
     End Sub
@@ -648,7 +648,7 @@ Public Class frmRasConnectionInfo
             iCount = iCount + 1
             code(iCount) = "}"
 
-            ReDim Preserve code(iCount + 1)
+            ReDim Preserve code(iCount)
             txtCSCode.Lines = code
         End With
     End Sub

@@ -1,0 +1,95 @@
+Imports CrystalDecisions.CrystalReports.Engine
+
+Public Class CodeBuilderTests
+
+    Private Shared ReadOnly ExampleReport As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Sales.rpt")
+
+    ''' <summary>
+    ''' Does what the Load Report button does once a file is chosen: loads it into the form's
+    ''' document and builds both codes from it.
+    ''' </summary>
+    Private Shared Sub Scan(ByVal form As frmRasConnectionInfo, ByVal reportFile As String)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim document As ReportDocument = GetType(frmRasConnectionInfo).GetField("boReportDocument", flags).GetValue(form)
+        document.Load(reportFile)
+        For Each builder As String In {"VBConnectionCode", "CSConnectionCode"}
+            GetType(frmRasConnectionInfo).GetMethod(builder, flags).Invoke(form, {document})
+        Next
+    End Sub
+
+    Private Shared Function Box(ByVal form As frmRasConnectionInfo, ByVal name As String) As String()
+        Return CType(form.Controls(name), TextBox).Lines
+    End Function
+
+    Private Shared Function ReportFile(ByVal ParamArray parts As XElement()) As String
+        Dim path As String = IO.Path.GetTempFileName()
+        Call <Report><%= parts %></Report>.Save(path)
+        Return path
+    End Function
+
+    Private Shared Function Table(ByVal className As String, Optional ByVal commandText As String = "") As XElement
+        Return <Table ClassName=<%= className %> Name="T" QualifiedName="dbo.T" Alias="T">
+                   <Property Name="QE_LogonProperties">
+                       <Property Name="Provider">SQLOLEDB</Property>
+                   </Property>
+                   <CommandText><%= commandText %></CommandText>
+               </Table>
+    End Function
+
+    <Fact>
+    Public Sub StartRunsTheForm()
+        Assert.Equal(GetType(frmRasConnectionInfo), GetType(frmRasConnectionInfo).Assembly.EntryPoint.DeclaringType)
+        Using form As New frmRasConnectionInfo
+            Assert.Equal("Create RAS Connection Info Code", form.Text)
+            Assert.Equal("Load Report to Scan", form.Controls("btnLoadReport").Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoadReportReplacesTheReportScannedBefore()
+        Using form As New frmRasConnectionInfo
+            Scan(form, ReportFile(Table("CrystalReports.Table")))
+            Scan(form, ExampleReport)
+            Dim vb As String() = Box(form, "txtVBCode")
+            Assert.DoesNotContain("boTable.Name = ""T""", vb)
+            Assert.Contains("boTable.Name = ""Customers""", vb)
+            Assert.DoesNotContain(Box(form, "txtCSCode"), Function(line) line.Contains("boTables[2]"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub VBCodeRebuildsEveryTable()
+        Using form As New frmRasConnectionInfo
+            Scan(form, ExampleReport)
+            Dim vb As String() = Box(form, "txtVBCode")
+            Assert.Equal("'Add these required Crystal Assemblies to your project", vb.First)
+            Assert.Equal("End Function", vb.Last)
+            Assert.Contains("Dim boTable As New CrystalDecisions.ReportAppServer.DataDefModel.CommandTable", vb)
+            Assert.Contains("boInnerPropertyBag.Add(""Data Source"", ""C:\data\sales.mdb"")", vb)
+            Assert.Contains("boMainPropertyBag.Add(""QE_LogonProperties"", boInnerPropertyBag)", vb)
+            Assert.Contains("boMainPropertyBag.Add(""SSO Enabled"", ""False"")", vb)
+            Assert.Contains("boConnectionInfo.Kind = CrConnectionInfoKindEnum.crConnectionInfoKindCRQE", vb)
+            Assert.Contains("boTable.Alias = ""Customers""", vb)
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables(0), boTable)", vb)
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables(1), boTable)", vb)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CSCodeRebuildsEveryTable()
+        Using form As New frmRasConnectionInfo
+            Scan(form, ExampleReport)
+            Dim cs As String() = Box(form, "txtCSCode")
+            Assert.Equal("//Add these required Crystal Assemblies to your project", cs.First)
+            Assert.Equal("}", cs.Last)
+            Assert.Contains("new CrystalDecisions.ReportAppServer.DataDefModel.CommandTable();", cs)
+            Assert.Contains("boInnerPropertyBag.Add(""Data Source"", @""C:\data\sales.mdb"");", cs)
+            Assert.Contains("boMainPropertyBag.Add(""QE_LogonProperties"", boInnerPropertyBag);", cs)
+            Assert.Contains("boConnectionInfo.Kind = CrConnectionInfoKindEnum.crConnectionInfoKindCRQE;", cs)
+            Assert.Contains("boTable.Alias = ""Customers"";", cs)
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[0], boTable);", cs)
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[1], boTable);", cs)
+        End Using
+    End Sub
+
+End Class
