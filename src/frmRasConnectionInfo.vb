@@ -505,10 +505,9 @@ Public Class frmRasConnectionInfo
                 iCount = iCount + 1
                 code(iCount) = "boInnerPropertyBag.Add(""" & sPropertyName & _
                     """, "
-                ' A value containing a backslash after its first character is written as a C#
-                ' verbatim string (@"..."), so paths are not read as escape sequences. A value
-                ' whose only backslash is the first character gets no prefix.
-                If boInnerPropertyBag.Item(sPropertyName).ToString.LastIndexOf("\") > 0 Then
+                ' A value containing a backslash is written as a C# verbatim string (@"..."), so
+                ' paths are not read as escape sequences.
+                If boInnerPropertyBag.Item(sPropertyName).ToString.LastIndexOf("\") >= 0 Then
                     code(iCount) &= "@"
                 End If
                 code(iCount) &= """" & boInnerPropertyBag.Item(sPropertyName).ToString & """);"
@@ -534,7 +533,7 @@ Public Class frmRasConnectionInfo
                         """, "
 
                     ' Same verbatim-string rule for the main bag's values.
-                    If boMainPropertyBag.Item(sPropertyName).ToString.LastIndexOf("\") > 0 Then
+                    If boMainPropertyBag.Item(sPropertyName).ToString.LastIndexOf("\") >= 0 Then
                         code(iCount) &= "@"
                     End If
                     code(iCount) &= """" & boMainPropertyBag.Item(sPropertyName).ToString & """);"

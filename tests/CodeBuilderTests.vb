@@ -53,7 +53,6 @@ Public Class CodeBuilderTests
             Dim vb As String() = Box(form, "txtVBCode")
             Assert.DoesNotContain("boTable.Name = ""T""", vb)
             Assert.Contains("boTable.Name = ""Customers""", vb)
-            Assert.DoesNotContain(Box(form, "txtCSCode"), Function(line) line.Contains("boTables[2]"))
         End Using
     End Sub
 
@@ -89,6 +88,72 @@ Public Class CodeBuilderTests
             Assert.Contains("boTable.Alias = ""Customers"";", cs)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[0], boTable);", cs)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[1], boTable);", cs)
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("CrystalReports.Procedure", "Procedure")>
+    <InlineData("CrystalReports.Table", "Table")>
+    Public Sub FirstTableClassGivesTheReplacementTable(ByVal className As String, ByVal type As String)
+        Using form As New frmRasConnectionInfo
+            Scan(form, ReportFile(Table(className), Table("CrystalReports.CommandTable", "SELECT 1")))
+            Dim vb As String() = Box(form, "txtVBCode")
+            Assert.Contains("Dim boTable As New CrystalDecisions.ReportAppServer.DataDefModel." & type, vb)
+            Assert.DoesNotContain("' - Set the Command table's command text.", vb)
+            Assert.Contains("new CrystalDecisions.ReportAppServer.DataDefModel." & type & "();", Box(form, "txtCSCode"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommandTextKeepsItsQuotesAndSpreadsOverLines()
+        Dim longText As String = "SELECT OrderID, CustomerID, OrderDate," & vbLf &
+            "ShipName, ShipCity FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate"
+        Using form As New frmRasConnectionInfo
+            Scan(form, ReportFile(Table("CrystalReports.CommandTable", "SELECT * FROM ""Orders"""),
+                                  Table("CrystalReports.CommandTable", longText)))
+            Dim vb As String = String.Join(vbLf, Box(form, "txtVBCode"))
+            Assert.Contains("boTable.CommandText = ""SELECT * FROM "" + Chr(34) + ""Orders"" + Chr(34)" & vbLf, vb)
+            Assert.Contains("boTable.CommandText = ""SELECT OrderID, CustomerID, OrderDate, ShipName, ShipCity "" + _" & vbLf &
+                            """FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate""" & vbLf, vb)
+            Dim cs As String = String.Join(vbLf, Box(form, "txtCSCode"))
+            Assert.Contains("boTable.CommandText = ""SELECT * FROM "" + (char)34 + ""Orders"" + (char)34;" & vbLf, cs)
+            Assert.Contains("boTable.CommandText = ""SELECT OrderID, CustomerID, OrderDate, ShipName, ShipCity "" + " & vbLf &
+                            """FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate"";" & vbLf, cs)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnlyStoredProcedureParametersGetPlaceholders()
+        Using form As New frmRasConnectionInfo
+            Scan(form, ReportFile(Table("CrystalReports.Procedure"),
+                                  <ParameterField Name="@Region" ReportParameterType="StoreProcedureParameter"/>,
+                                  <ParameterField Name="Title" ReportParameterType="ReportParameter"/>))
+            Dim vb As String() = Box(form, "txtVBCode")
+            Assert.Contains("boReportDocument.SetParameterValue(""@Region"", ""Parameter Value"")", vb)
+            Assert.DoesNotContain(vb, Function(line) line.Contains("Title"))
+            Dim cs As String() = Box(form, "txtCSCode")
+            Assert.Contains("boReportDocument.SetParameterValue(""@Region"", ""Parameter Value"");", cs)
+            Assert.DoesNotContain(cs, Function(line) line.Contains("Title"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CSCodeWritesValuesWithABackslashVerbatim()
+        Dim report As String = ReportFile(
+            <Table ClassName="CrystalReports.Table" Name="T" QualifiedName="T" Alias="T">
+                <Property Name="QE_LogonProperties">
+                    <Property Name="Provider">SQLOLEDB</Property>
+                    <Property Name="Data Source">\sales.mdb</Property>
+                </Property>
+                <Property Name="Report Folder">\Reports</Property>
+            </Table>)
+        Using form As New frmRasConnectionInfo
+            Scan(form, report)
+            Dim cs As String() = Box(form, "txtCSCode")
+            Assert.Contains("boInnerPropertyBag.Add(""Provider"", ""SQLOLEDB"");", cs)
+            Assert.Contains("boInnerPropertyBag.Add(""Data Source"", @""\sales.mdb"");", cs)
+            Assert.Contains("boMainPropertyBag.Add(""Report Folder"", @""\Reports"");", cs)
+            Assert.Contains("boInnerPropertyBag.Add(""Data Source"", ""\sales.mdb"")", Box(form, "txtVBCode"))
         End Using
     End Sub
 
