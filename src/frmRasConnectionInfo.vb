@@ -148,6 +148,7 @@ Public Class frmRasConnectionInfo
             ' Every logon property is copied as a string literal of its current ToString value.
             ' Values that are not strings come back as text in the generated code.
             For Each sPropertyName In oProperties
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 code(iCount) = "boInnerPropertyBag.Add(""" & sPropertyName & _
                     """, """ & boInnerPropertyBag.Item(sPropertyName).ToString & """)"
@@ -162,6 +163,7 @@ Public Class frmRasConnectionInfo
             sMainBOName = "boInnerPropertyBag"
 
             For Each sPropertyName In oProperties
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 ' The logon properties are emitted as a reference to the inner bag built above,
                 ' not as text. Their ToString would not rebuild the nested bag.
@@ -231,6 +233,7 @@ Public Class frmRasConnectionInfo
             ' This loop reuses boTable. After it ends, boTable holds the last table in the report,
             ' not the first.
             For Each boTable In boReportDocument.ReportClientDocument.DatabaseController.Database.Tables
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 code(iCount) = "boTable.Name = """ & boTable.Name & """"
                 iCount = iCount + 1
@@ -274,6 +277,7 @@ Public Class frmRasConnectionInfo
                 iCount = iCount + 1
                 code(iCount) = "'**EDIT** Set the value for the Stored Procedure parameters."
                 For Each paramField In boReportDocument.ParameterFields
+                    ReDim Preserve code(iCount + 100)
                     ' Placeholders are written only for stored-procedure parameters; other report
                     ' parameters are left out.
                     If paramField.ReportParameterType = CrystalDecisions.Shared.ParameterType.StoreProcedureParameter Then
@@ -291,7 +295,7 @@ Public Class frmRasConnectionInfo
             iCount = iCount + 1
             code(iCount) = "End Function"
 
-            ' Shrinks the 101-entry buffer to the lines written, so the unused entries are not
+            ' Shrinks the buffer to the lines written, so the unused entries are not
             ' shown as blank lines.
             ReDim Preserve code(iCount)
             txtVBCode.Lines = code
@@ -346,7 +350,10 @@ Public Class frmRasConnectionInfo
 
                 Dim realLineBreaker As Char = " "c
 
-                If sCommandText.Contains(Chr(34)) Then
+                If sCommandText.IndexOf(If(sCommandText.Contains(Chr(34)), " + Chr(34) + ", " "), i + 1) < 0 Then
+                    ' No joint or space is left past i, so the rest follows in one piece.
+                    i = sCommandText.Length
+                ElseIf sCommandText.Contains(Chr(34)) Then
                     ' IndexOf finds the start of the 13-character " + Chr(34) + " joint, and +12
                     ' moves to its trailing space. The chunk therefore ends in a space, which is
                     ' what lets the "_" that follows act as a VB line continuation. Example: a
@@ -502,6 +509,7 @@ Public Class frmRasConnectionInfo
             oProperties = boInnerPropertyBag.PropertyIDs
 
             For Each sPropertyName In oProperties
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 code(iCount) = "boInnerPropertyBag.Add(""" & sPropertyName & _
                     """, "
@@ -523,6 +531,7 @@ Public Class frmRasConnectionInfo
             sMainBOName = "boInnerPropertyBag"
 
             For Each sPropertyName In oProperties
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 If sPropertyName = "QE_LogonProperties" Then
                     code(iCount) = "//Add the QE_LogonProperties we set in the boInnerPropertyBag Object"
@@ -592,6 +601,7 @@ Public Class frmRasConnectionInfo
 
             iTableNumber = 0
             For Each boTable In boReportDocument.ReportClientDocument.DatabaseController.Database.Tables
+                ReDim Preserve code(iCount + 100)
                 iCount = iCount + 1
                 code(iCount) = "boTable.Name = """ & boTable.Name & """;"
                 iCount = iCount + 1
@@ -632,6 +642,7 @@ Public Class frmRasConnectionInfo
                 iCount = iCount + 1
                 code(iCount) = "//**EDIT** Set the value for the Stored Procedure parameters."
                 For Each paramField In boReportDocument.ParameterFields
+                    ReDim Preserve code(iCount + 100)
                     If paramField.ReportParameterType = CrystalDecisions.Shared.ParameterType.StoreProcedureParameter Then
                         iCount = iCount + 1
                         code(iCount) = "boReportDocument.SetParameterValue(""" & _
@@ -685,7 +696,9 @@ Public Class frmRasConnectionInfo
         If sCommandText.Length > 100 Then
             For iLine As Integer = 0 To Math.Round(sCommandText.Length / 50) - 1
                 Dim realLineBreaker As Char = " "c
-                If sCommandText.Contains(Chr(34)) Then
+                If sCommandText.IndexOf(If(sCommandText.Contains(Chr(34)), " + (char)34 + ", " "), i + 1) < 0 Then
+                    i = sCommandText.Length
+                ElseIf sCommandText.Contains(Chr(34)) Then
                     ' IndexOf finds the start of the 14-character " + (char)34 + " joint, and +12
                     ' lands on its second "+". Each chunk therefore ends with the C# concatenation
                     ' operator, and the next line begins with the space that follows it.

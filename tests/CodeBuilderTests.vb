@@ -71,6 +71,8 @@ Public Class CodeBuilderTests
             Assert.Contains("boTable.Alias = ""Customers""", vb)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables(0), boTable)", vb)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables(1), boTable)", vb)
+            Scan(form, ReportFile(Enumerable.Repeat(Table("CrystalReports.Table"), 12).ToArray()))
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables(11), boTable)", Box(form, "txtVBCode"))
         End Using
     End Sub
 
@@ -88,6 +90,8 @@ Public Class CodeBuilderTests
             Assert.Contains("boTable.Alias = ""Customers"";", cs)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[0], boTable);", cs)
             Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[1], boTable);", cs)
+            Scan(form, ReportFile(Enumerable.Repeat(Table("CrystalReports.Table"), 12).ToArray()))
+            Assert.Contains("boReportDocument.ReportClientDocument.DatabaseController.SetTableLocation(boTables[11], boTable);", Box(form, "txtCSCode"))
         End Using
     End Sub
 
@@ -108,17 +112,26 @@ Public Class CodeBuilderTests
     Public Sub CommandTextKeepsItsQuotesAndSpreadsOverLines()
         Dim longText As String = "SELECT OrderID, CustomerID, OrderDate," & vbLf &
             "ShipName, ShipCity FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate"
+        ' Past the first break neither a quote nor a space is left to split at.
+        Dim quotedFirst As String = "SELECT ""ID"" FROM Orders WHERE ShipRegion = 'West' AND ShipCity = 'Seattle' ORDER BY OrderDate"
+        Dim noSpaces As String = "SELECT * FROM Orders WHERE OrderID IN (" & String.Join(",", Enumerable.Range(1, 30)) & ")"
         Using form As New frmRasConnectionInfo
             Scan(form, ReportFile(Table("CrystalReports.CommandTable", "SELECT * FROM ""Orders"""),
-                                  Table("CrystalReports.CommandTable", longText)))
+                                  Table("CrystalReports.CommandTable", longText),
+                                  Table("CrystalReports.CommandTable", quotedFirst),
+                                  Table("CrystalReports.CommandTable", noSpaces)))
             Dim vb As String = String.Join(vbLf, Box(form, "txtVBCode"))
             Assert.Contains("boTable.CommandText = ""SELECT * FROM "" + Chr(34) + ""Orders"" + Chr(34)" & vbLf, vb)
             Assert.Contains("boTable.CommandText = ""SELECT OrderID, CustomerID, OrderDate, ShipName, ShipCity "" + _" & vbLf &
                             """FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate""" & vbLf, vb)
+            Assert.Contains("boTable.CommandText = """ & quotedFirst.Replace("""ID""", """ + Chr(34) + ""ID"" + Chr(34) + """) & """" & vbLf, vb)
+            Assert.Contains("boTable.CommandText = """ & noSpaces & """" & vbLf, vb)
             Dim cs As String = String.Join(vbLf, Box(form, "txtCSCode"))
             Assert.Contains("boTable.CommandText = ""SELECT * FROM "" + (char)34 + ""Orders"" + (char)34;" & vbLf, cs)
             Assert.Contains("boTable.CommandText = ""SELECT OrderID, CustomerID, OrderDate, ShipName, ShipCity "" + " & vbLf &
                             """FROM Orders WHERE ShipRegion = 'West' ORDER BY OrderDate"";" & vbLf, cs)
+            Assert.Contains("boTable.CommandText = """ & quotedFirst.Replace("""ID""", """ + (char)34 + ""ID"" + (char)34 + """) & """;" & vbLf, cs)
+            Assert.Contains("boTable.CommandText = """ & noSpaces & """;" & vbLf, cs)
         End Using
     End Sub
 
