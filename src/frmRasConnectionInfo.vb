@@ -322,7 +322,7 @@ Public Class frmRasConnectionInfo
         sCommandText = cmTbl.CommandText.Trim
         ' Only CR+LF pairs are joined into spaces. The command must fit one string literal, whose
         ' opening quote the caller has already written.
-        sCommandText = sCommandText.Replace(Chr(13) & Chr(10), " ")
+        sCommandText = sCommandText.Replace(vbCrLf, " ")
 
         ' Each double quote inside the command text becomes: closing quote, Chr(34), opening
         ' quote. That keeps the generated VB string literal valid. Example: SELECT "A" FROM T
@@ -678,7 +678,7 @@ Public Class frmRasConnectionInfo
         i = 50
 
         sCommandText = cmTbl.CommandText.Trim
-        sCommandText = sCommandText.Replace(Chr(13) & Chr(10), " ")
+        sCommandText = sCommandText.Replace(vbCrLf, " ")
 
         ' Same quote handling as the VB version, but with (char)34 so the generated C# expression
         ' stays valid. A trailing quote becomes a final (char)34, which the EndsWith("(char)34")
