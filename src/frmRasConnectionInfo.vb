@@ -348,8 +348,6 @@ Public Class frmRasConnectionInfo
             ' For below.
             For iLine As Integer = 0 To Math.Round(sCommandText.Length / 50) - 1
 
-                Dim realLineBreaker As Char = " "c
-
                 If sCommandText.IndexOf(If(sCommandText.Contains(Chr(34)), " + Chr(34) + ", " "), i + 1) < 0 Then
                     ' No joint or space is left past i, so the rest follows in one piece.
                     i = sCommandText.Length
@@ -366,7 +364,7 @@ Public Class frmRasConnectionInfo
                     ' Without quotes, the split happens at the first space after position i. This
                     ' closes the literal, adds " + _", and reopens it on the next line, so words
                     ' are never cut in half.
-                    i = sCommandText.IndexOf(realLineBreaker, i + 1)
+                    i = sCommandText.IndexOf(" "c, i + 1)
                     sText = sText & sCommandText.Substring(icount, i - icount + 1) & Chr(34) & " + _" & vbCrLf & Chr(34)
                     icount = (i + 1)
                     i = (i + 50)
@@ -695,7 +693,6 @@ Public Class frmRasConnectionInfo
 
         If sCommandText.Length > 100 Then
             For iLine As Integer = 0 To Math.Round(sCommandText.Length / 50) - 1
-                Dim realLineBreaker As Char = " "c
                 If sCommandText.IndexOf(If(sCommandText.Contains(Chr(34)), " + (char)34 + ", " "), i + 1) < 0 Then
                     i = sCommandText.Length
                 ElseIf sCommandText.Contains(Chr(34)) Then
@@ -709,7 +706,7 @@ Public Class frmRasConnectionInfo
                 Else
                     ' Same split at the first space after i. Here the C# line ends with " +"
                     ' because C# needs no line-continuation character.
-                    i = sCommandText.IndexOf(realLineBreaker, i + 1)
+                    i = sCommandText.IndexOf(" "c, i + 1)
                     sText = sText & sCommandText.Substring(icount, i - icount + 1) & Chr(34) & " + " & vbCrLf & Chr(34)
                     icount = (i + 1)
                     i = (i + 50)
