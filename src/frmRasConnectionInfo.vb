@@ -310,11 +310,11 @@ Public Class frmRasConnectionInfo
     Private Function GetCommandTextVB(ByVal cmTbl As CommandTable) As String
 
         Dim i As Integer,
-            icount As Integer,
+            iStart As Integer,
             sCommandText As String = "",
             sText As String = ""
 
-        icount = 0
+        iStart = 0
         ' The first break is searched for after character 50, and every later break about 50
         ' characters past the previous one.
         i = 50
@@ -355,18 +355,18 @@ Public Class frmRasConnectionInfo
                     ' IndexOf finds the start of the 13-character " + Chr(34) + " joint, and +12
                     ' moves to its trailing space. The chunk therefore ends in a space, which is
                     ' what lets the "_" that follows act as a VB line continuation. Example: a
-                    ' joint found at 60 gives i = 72, so characters icount..72 are taken.
+                    ' joint found at 60 gives i = 72, so characters iStart..72 are taken.
                     i = sCommandText.IndexOf(" + Chr(34) + ", i + 1) + 12  'lenght of Chr(34) + Chr(34) & 2 extra
-                    sText = sText & sCommandText.Substring(icount, i - icount + 1) & "_" & vbCrLf
-                    icount = (i + 1)
+                    sText = sText & sCommandText.Substring(iStart, i - iStart + 1) & "_" & vbCrLf
+                    iStart = (i + 1)
                     i = (i + 50)
                 Else
                     ' Without quotes, the split happens at the first space after position i. This
                     ' closes the literal, adds " + _", and reopens it on the next line, so words
                     ' are never cut in half.
                     i = sCommandText.IndexOf(" "c, i + 1)
-                    sText = sText & sCommandText.Substring(icount, i - icount + 1) & Chr(34) & " + _" & vbCrLf & Chr(34)
-                    icount = (i + 1)
+                    sText = sText & sCommandText.Substring(iStart, i - iStart + 1) & Chr(34) & " + _" & vbCrLf & Chr(34)
+                    iStart = (i + 1)
                     i = (i + 50)
                 End If
 
@@ -375,9 +375,9 @@ Public Class frmRasConnectionInfo
                 ' with Chr(34).
                 If (sCommandText.Length - i) <= 50 Then
                     If sCommandText.EndsWith("Chr(34)") Then
-                        sText &= sCommandText.Substring(icount, sCommandText.Length - icount)
+                        sText &= sCommandText.Substring(iStart, sCommandText.Length - iStart)
                     Else
-                        sText = sText & sCommandText.Substring(icount, sCommandText.Length - icount) & Chr(34)
+                        sText = sText & sCommandText.Substring(iStart, sCommandText.Length - iStart) & Chr(34)
                     End If
                     Exit For
                 End If
@@ -668,11 +668,11 @@ Public Class frmRasConnectionInfo
     Private Function GetCommandTextCS(ByVal cmTbl As CommandTable) As String
 
         Dim i As Integer,
-            icount As Integer,
+            iStart As Integer,
             sCommandText As String = "",
             sText As String = ""
 
-        icount = 0
+        iStart = 0
         i = 50
 
         sCommandText = cmTbl.CommandText.Trim
@@ -700,15 +700,15 @@ Public Class frmRasConnectionInfo
                     ' lands on its second "+". Each chunk therefore ends with the C# concatenation
                     ' operator, and the next line begins with the space that follows it.
                     i = sCommandText.IndexOf(" + (char)34 + ", i + 1) + 12 'lenght of (char)34 + Chr(34) & 2 extra
-                    sText = sText & sCommandText.Substring(icount, i - icount + 1) & vbCrLf
-                    icount = (i + 1)
+                    sText = sText & sCommandText.Substring(iStart, i - iStart + 1) & vbCrLf
+                    iStart = (i + 1)
                     i = (i + 50)
                 Else
                     ' Same split at the first space after i. Here the C# line ends with " +"
                     ' because C# needs no line-continuation character.
                     i = sCommandText.IndexOf(" "c, i + 1)
-                    sText = sText & sCommandText.Substring(icount, i - icount + 1) & Chr(34) & " + " & vbCrLf & Chr(34)
-                    icount = (i + 1)
+                    sText = sText & sCommandText.Substring(iStart, i - iStart + 1) & Chr(34) & " + " & vbCrLf & Chr(34)
+                    iStart = (i + 1)
                     i = (i + 50)
                 End If
 
@@ -716,9 +716,9 @@ Public Class frmRasConnectionInfo
                 ' statement.
                 If (sCommandText.Length - i) <= 50 Then
                     If sCommandText.EndsWith("(char)34") Then
-                        sText = sText & sCommandText.Substring(icount, sCommandText.Length - icount) & ";"
+                        sText = sText & sCommandText.Substring(iStart, sCommandText.Length - iStart) & ";"
                     Else
-                        sText = sText & sCommandText.Substring(icount, sCommandText.Length - icount) & Chr(34) & ";"
+                        sText = sText & sCommandText.Substring(iStart, sCommandText.Length - iStart) & Chr(34) & ";"
                     End If
                     Exit For
                 End If
